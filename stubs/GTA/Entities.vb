@@ -407,6 +407,8 @@ Namespace GTA
         Public SecondaryTask As String = ""
         Friend moveTarget As Vector3?
         Friend moveSpeed As Single
+        ''' <summary>A driver's temporary vehicle action (TASK_VEHICLE_TEMP_ACTION) and the game time it ends.</summary>
+        Friend tempAction, tempActionUntil As Integer
         Friend fleeFrom As Entity
         Friend combatTarget As Entity
         Public RelationshipGroup As Integer
@@ -553,6 +555,7 @@ Namespace GTA
             ped.TaskName = name
             ped.moveTarget = target
             ped.moveSpeed = speed
+            ped.tempActionUntil = 0
             ped.fleeFrom = flee
             ped.combatTarget = combat
         End Sub
@@ -630,6 +633,8 @@ Namespace GTA
 
         Friend Sub TempAction(vehicle As Vehicle, action As Integer, time As Integer)
             SetTask("TempAction " & action)
+            ped.tempAction = action
+            ped.tempActionUntil = StandIn.GameTime + time
         End Sub
     End Class
 

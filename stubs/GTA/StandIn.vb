@@ -363,6 +363,7 @@ Namespace GTA
                     End If
                     Dim driver As Ped = v.GetPedOnSeat(VehicleSeat.Driver)
                     If Not driven AndAlso driver IsNot Nothing AndAlso driver.moveTarget.HasValue Then driven = MoveToward(v, driver.moveTarget.Value, System.Math.Min(driver.moveSpeed, 30))
+                    If Not driven AndAlso driver IsNot Nothing AndAlso driver.tempActionUntil >= GameTime Then driven = TempDrive(v, driver.tempAction, dt)
                 ElseIf TypeOf e Is Ped Then
                     Dim p As Ped = DirectCast(e, Ped)
                     For Each key As String In p.Anims.Keys.ToArray()
@@ -384,6 +385,28 @@ Namespace GTA
                 e.pos += e.vel * dt
             Next
         End Sub
+
+        ''' <summary>
+        ''' A temporary vehicle action: forward (9, 23, 32) or reverse (3, 28) speeds up 10 m/s² that
+        ''' way, 7/8 (forward) and 13/14 (reverse) also steer left/right (60 °/s while moving), the
+        ''' brakes (1, 6, 24, 27) and a burnout (30) slow it 15 m/s².
+        ''' </summary>
+        Private Shared Function TempDrive(v As Vehicle, action As Integer, dt As Single) As Boolean
+            Dim speed As Single = Vector3.Dot(v.Velocity, v.Forward)
+            Dim turn As Single = 0
+            Select Case action
+                Case 9, 23, 32 : speed += 10 * dt
+                Case 7, 8 : speed += 10 * dt : turn = If(action = 7, 60, -60)
+                Case 3, 28 : speed -= 10 * dt
+                Case 13, 14 : speed -= 10 * dt : turn = If(action = 13, 60, -60)
+                Case 1, 6, 24, 27, 30 : speed = System.Math.Sign(speed) * System.Math.Max(0, System.Math.Abs(speed) - 15 * dt)
+                Case Else : Return False
+            End Select
+            speed = System.Math.Min(30, System.Math.Max(-10, speed))
+            v.Heading = (v.Heading + turn * System.Math.Sign(speed) * dt + 360) Mod 360
+            v.Velocity = v.Forward * speed
+            Return True
+        End Function
 
         ''' <summary>Sets the velocity toward the target; False once there.</summary>
         Private Shared Function MoveToward(e As Entity, target As Vector3, speed As Single) As Boolean
