@@ -347,8 +347,21 @@ Namespace GTA
         Private Shared Sub StepWorld()
             GameTime += FrameMs
             Dim dt As Single = FrameMs / 1000.0F
+            ' Train cars are coupled: a car touching a driven train car (one with a cruise speed),
+            ' directly or through other cars, moves with it (1 m of slack in each coupling).
+            Dim trainCars As Vehicle() = Entities.OfType(Of Vehicle)().Where(Function(x) Not x.deleted AndAlso x.Model.IsTrain).ToArray()
+            Dim coupled As New Dictionary(Of Vehicle, Vehicle)
+            Dim leads As New Queue(Of Vehicle)(trainCars.Where(Function(x) x.CruiseSpeed.HasValue))
+            Do While leads.Count > 0
+                Dim lead As Vehicle = leads.Dequeue()
+                For Each car As Vehicle In trainCars
+                    If car.CruiseSpeed.HasValue OrElse coupled.ContainsKey(car) OrElse car.Position.DistanceTo(lead.Position) > car.Radius + lead.Radius + 1 Then Continue For
+                    coupled(car) = If(coupled.ContainsKey(lead), coupled(lead), lead)
+                    leads.Enqueue(car)
+                Next
+            Loop
             For Each e As Entity In Entities.ToArray()
-                If e.deleted OrElse e.attachedTo IsNot Nothing Then Continue For
+                If e.deleted OrElse e.attachedTo IsNot Nothing OrElse (TypeOf e Is Vehicle AndAlso coupled.ContainsKey(DirectCast(e, Vehicle))) Then Continue For
                 Dim driven As Boolean = False
                 If TypeOf e Is Vehicle Then
                     Dim v As Vehicle = DirectCast(e, Vehicle)
@@ -382,6 +395,10 @@ Namespace GTA
                 If e.frozen Then Continue For
                 If Not driven Then e.vel *= 0.98F
                 e.pos += e.vel * dt
+            Next
+            For Each car As KeyValuePair(Of Vehicle, Vehicle) In coupled
+                car.Key.vel = car.Value.vel
+                If Not car.Key.frozen Then car.Key.pos += car.Key.vel * dt
             Next
         End Sub
 
