@@ -102,7 +102,7 @@ Public Class CityHackTests
     Public Sub SecondAtmHackReleasesThePreviousRunsPedsAndGathersThemAtTheNewAtm()
         StartScript()
         Dim first As Entity = Spawn("prop", "prop_atm_01", 0, 8)
-        Dim second As Entity = Spawn("prop", "prop_fleeca_atm", 8, 8)
+        Dim second As Entity = Spawn("prop", "prop_fleeca_atm", 3, 14)
         Dim civilian As Ped = Peds("a_m_y_business_01", 5, -5)(0)
         ' Not wanted: a cop joins too.
         Dim cop As Ped = Peds("s_m_y_cop_01", -30, 0)(0)
@@ -118,9 +118,11 @@ Public Class CityHackTests
         For Each p As Ped In {civilian, cop}
             Assert.Contains(StandIn.CallsOf(Hash.SET_BLOCKING_OF_NON_TEMPORARY_EVENTS), Function(c) c.Args(0) Is p AndAlso False.Equals(c.Args(1)))
         Next
-        Steps(4)
-        ' The new drop point is 2 m behind the second ATM: (8, 6).
-        Assert.True(Flat(civilian.Position, 8, 6) < 4, civilian.Position.ToString())
+        Steps(6)
+        ' Still on screen, so released rather than deleted; the new drop point is 2 m behind the
+        ' second ATM: (3, 12).
+        Assert.True(civilian.Exists())
+        Assert.True(Flat(civilian.Position, 3, 12) < 4, civilian.Position.ToString())
         Assert.True(Mission(civilian))
     End Sub
 
