@@ -86,7 +86,10 @@ Module Host
             Case "road" : StandIn.RoadNodes.Add(New KeyValuePair(Of Vector3, Single)(V(w, 1), N(w(4))))
             Case "damage" : StandIn.Damage(E(w(1)), Integer.Parse(w(2), inv))
             Case "turn" : DirectCast(E(w(1)), Vehicle).TurnRate = N(w(2))
-            Case "weapon" : StandIn.GiveWeapon(StandIn.PlayerPed, w(1), Integer.Parse(w(2), inv), If(w.Length > 3, Integer.Parse(w(3), inv), Integer.Parse(w(2), inv)))
+            Case "weapon"
+                Dim ped As Ped = If(w(w.Length - 1).StartsWith("#"), DirectCast(E(w(w.Length - 1)), Ped), StandIn.PlayerPed)
+                If ped IsNot StandIn.PlayerPed Then w = w.Take(w.Length - 1).ToArray()
+                StandIn.GiveWeapon(ped, w(1), Integer.Parse(w(2), inv), If(w.Length > 3, Integer.Parse(w(3), inv), Integer.Parse(w(2), inv)))
             Case "wanted" : Game.Player.WantedLevel = Integer.Parse(w(1), inv)
             Case "tick"
                 For i As Integer = 1 To If(w.Length > 1, Integer.Parse(w(1), inv), 1)
