@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Threading
 
 ''' <summary>The player's HUD, the radio panel on the Q key, and the menu another script opens.</summary>
@@ -28,23 +27,33 @@ Public Class HudRadioMenuTests
     <Fact>
     Public Sub BatteryBelowOneChargeIsRedAndRechargesToACellAndNoFurtherThanThree()
         StartScript()
+        StandIn.Clock = New TimeSpan(22, 0, 0)
+        Ticks(2)
+        ' A blackout from the wheel (hacker slot straight down, five steps back) spends all three
+        ' charges; it fires once the phone is up.
+        StandIn.ControlsDown.Add(SelectWeapon)
+        Ticks(2)
+        StandIn.MouseY = 150
         Ticks(1)
-        ' A blackout or an area hack leaves the battery below one charge.
-        Battery = 0.5
-        Ticks(1)
+        For i As Integer = 1 To 5
+            Press(WheelPrev)
+        Next
+        StandIn.ControlsDown.Remove(SelectWeapon)
+        Ticks(25)
+        Thread.Sleep(200)
+        Ticks(2)
         Assert.Equal(System.Drawing.Color.Red.ToArgb(), BatteryFrame().Color.ToArgb())
         Assert.Equal(0, Drawn("texture", "battery_cell_"))
-        ' 0.0015 a tick: 0.5 more takes 334 ticks.
-        Ticks(330)
+        ' 0.0015 a tick: one charge takes 667 ticks.
+        Ticks(600)
         Assert.Equal(0, Drawn("texture", "battery_cell_"))
-        Ticks(10)
+        Ticks(100)
         Assert.Equal(System.Drawing.Color.White.ToArgb(), BatteryFrame().Color.ToArgb())
         Assert.Equal(1, Drawn("texture", "battery_cell_1.png"))
         Assert.Equal(0, Drawn("texture", "battery_cell_2.png"))
-        Battery = 2.99
-        Ticks(20)
-        Assert.Equal(3.0, Battery)
+        Ticks(2000)
         Assert.Equal(3, Drawn("texture", "battery_cell_"))
+        Assert.Equal(0, Drawn("texture", "battery_cell_4"))
     End Sub
 
     <Fact>
@@ -227,21 +236,6 @@ Public Class HudRadioMenuTests
     End Sub
 
     ' ---- helpers ----
-
-    Private Shared Property Battery As Double
-        Get
-            Return CDbl(BatteryField.GetValue(Nothing))
-        End Get
-        Set(value As Double)
-            BatteryField.SetValue(Nothing, value)
-        End Set
-    End Property
-
-    Private Shared ReadOnly Property BatteryField As FieldInfo
-        Get
-            Return GetType(Global.WatchDogsV.WatchDogsV).GetField("ea", BindingFlags.Static Or BindingFlags.NonPublic)
-        End Get
-    End Property
 
     Private Shared Function BatteryFrame() As StandIn.DrawItem
         Return StandIn.Frame.Single(Function(d) d.Name.EndsWith("\battery.png"))
