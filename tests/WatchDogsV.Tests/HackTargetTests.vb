@@ -2,14 +2,6 @@ Imports System.Threading
 
 ''' <summary>Finding, aiming and hacking targets: devices, cars and helicopters.</summary>
 Public Class HackTargetTests
-    ''' <summary>Holds a control for some ticks, then lets it go for one.</summary>
-    Private Sub HoldControl(control As Integer, n As Integer)
-        StandIn.ControlsDown.Add(control)
-        Ticks(n)
-        StandIn.ControlsDown.Remove(control)
-        Ticks(1)
-    End Sub
-
     ''' <summary>Ticks until the aimed target's key prompt is drawn (False when it never is).</summary>
     Private Function TickUntilSelected(n As Integer) As Boolean
         For i As Integer = 1 To n

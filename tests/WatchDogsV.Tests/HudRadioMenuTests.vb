@@ -29,17 +29,9 @@ Public Class HudRadioMenuTests
         StartScript()
         StandIn.Clock = New TimeSpan(22, 0, 0)
         Ticks(2)
-        ' A blackout from the wheel (hacker slot straight down, five steps back) spends all three
-        ' charges; it fires once the phone is up.
-        StandIn.ControlsDown.Add(SelectWeapon)
-        Ticks(2)
-        StandIn.MouseY = 150
-        Ticks(1)
-        For i As Integer = 1 To 5
-            Press(WheelPrev)
-        Next
-        StandIn.ControlsDown.Remove(SelectWeapon)
-        Ticks(25)
+        ' The wheel's blackout spends all three charges; it fires once the phone is up.
+        UseHackerRow(5)
+        Ticks(24)
         Thread.Sleep(200)
         Ticks(2)
         Assert.Equal(System.Drawing.Color.Red.ToArgb(), BatteryFrame().Color.ToArgb())

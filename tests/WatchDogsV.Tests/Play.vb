@@ -43,6 +43,30 @@ Public Module Play
         Ticks(1)
     End Sub
 
+    ''' <summary>Holds a control for some ticks, then lets it go for one.</summary>
+    Public Sub HoldControl(control As Integer, n As Integer)
+        StandIn.ControlsDown.Add(control)
+        Ticks(n)
+        StandIn.ControlsDown.Remove(control)
+        Ticks(1)
+    End Sub
+
+    ''' <summary>
+    ''' Opens the weapon wheel (Tab), points it straight down at the hacker slot and steps back from
+    ''' its start: 1 accelerate, 2 burnout, 3 burst engine, 4 alarm, 5 blackout; then lets Tab go.
+    ''' </summary>
+    Public Sub UseHackerRow(stepsBack As Integer)
+        StandIn.ControlsDown.Add(SelectWeapon)
+        Ticks(2)
+        StandIn.MouseY = 150
+        Ticks(1)
+        For i As Integer = 1 To stepsBack
+            Press(WheelPrev)
+        Next
+        StandIn.ControlsDown.Remove(SelectWeapon)
+        Ticks(1)
+    End Sub
+
     ''' <summary>Presses a control for one tick and lets it go for one.</summary>
     Public Sub Press(control As Integer)
         StandIn.ControlsDown.Add(control)

@@ -17,10 +17,7 @@ Public Class RemoteViewTests
     Private Sub HackWithController(e As Entity)
         AimAtIcon(e)
         Ticks(25)
-        StandIn.ControlsDown.Add(VehAttack)
-        Ticks(120)
-        StandIn.ControlsDown.Remove(VehAttack)
-        Ticks(1)
+        HoldControl(VehAttack, 120)
     End Sub
 
     ''' <summary>The action of the last temp action issued on the car.</summary>

@@ -23,14 +23,6 @@ Public Class TrainTests
         Assert.True(Shows("train_" & [next] & ".png"), [next])
     End Sub
 
-    ''' <summary>Holds the controller's hack control until the hack triggers.</summary>
-    Private Sub HoldHack()
-        StandIn.ControlsDown.Add(VehAttack)
-        Ticks(120)
-        StandIn.ControlsDown.Remove(VehAttack)
-        Ticks(1)
-    End Sub
-
     Private Function TrainCars() As List(Of Vehicle)
         Return StandIn.Entities.OfType(Of Vehicle)().Where(Function(v) v.Model.IsTrain).ToList()
     End Function
@@ -44,7 +36,7 @@ Public Class TrainTests
         Cycle("stop", "go")
         Cycle("go", "return")
         Cycle("return", "derail")
-        HoldHack()
+        HoldControl(VehAttack, 120)
         Assert.Equal(1000.0F, engine.CruiseSpeed)
         Return driver
     End Function
@@ -80,11 +72,11 @@ Public Class TrainTests
         StandIn.UsingController = True
         AimAtIcon(going)
         Cycle("stop", "go")
-        HoldHack()
+        HoldControl(VehAttack, 120)
         Assert.Equal(15.0F, going.CruiseSpeed)
         AimAtIcon(back)
         Cycle("go", "return")
-        HoldHack()
+        HoldControl(VehAttack, 120)
         Assert.Equal(-15.0F, back.CruiseSpeed)
         Assert.True(going.Position.Y > 12 AndAlso back.Position.Y < 12)
         Assert.Equal(New Vector3(-8, 12, 0), stopped.Position)

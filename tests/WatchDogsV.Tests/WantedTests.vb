@@ -253,16 +253,9 @@ Public Class WantedTests
         runner.Task.FleeFrom(Player)
         Ticks(25)
         Assert.All(walkers, Sub(p) Assert.Equal("", p.TaskName))
-        ' The weapon wheel: held, mouse down to the slot, back five entries to the blackout, let go.
-        StandIn.ControlsDown.Add(Play.SelectWeapon)
-        Ticks(1)
-        StandIn.MouseY = 100
-        Ticks(1)
-        For i As Integer = 1 To 5
-            Press(Play.WheelPrev)
-        Next
-        StandIn.ControlsDown.Remove(Play.SelectWeapon)
-        Ticks(12)
+        ' The weapon wheel's blackout.
+        UseHackerRow(5)
+        Ticks(11)
         Assert.All(walkers, Sub(p) Assert.StartsWith("RunTo", p.TaskName))
         Assert.StartsWith("CruiseWithVehicle", driver.TaskName)
         Assert.Equal("", cop.TaskName)

@@ -18,18 +18,6 @@ Public Class WheelBlackoutTests
         Ticks(1)
     End Sub
 
-    ''' <summary>
-    ''' Points the wheel straight down (slot 5) and steps back from its start: 1 accelerate,
-    ''' 2 burnout, 3 burst engine, 4 alarm, 5 blackout; then lets Tab go.
-    ''' </summary>
-    Private Sub UseHackerRow(stepsBack As Integer)
-        OpenWheel(0, 150)
-        For i As Integer = 1 To stepsBack
-            Press(WheelPrev)
-        Next
-        Release()
-    End Sub
-
     Private Function Label(text As String) As Boolean
         Return StandIn.Frame.Any(Function(d) d.Kind = "text" AndAlso d.Name = text)
     End Function
