@@ -487,6 +487,7 @@ Namespace GTA
         Private Const StationCountNative As ULong = &HF1620ECB50E01DE7UL
         Private Const TrackIdNative As ULong = &H50B196FC9ED6545BUL
         Private Const SkipTrackNative As ULong = &H6DDBBDD98E2E9C25UL
+        Private Const ClearLosInFrontNative As ULong = &H267D00AF114F17AUL
         Private Shared ReadOnly vehicleBones As String() = {"windscreen", "headlight_l", "headlight_r", "taillight_l", "taillight_r", "brakelight_l", "brakelight_r", "reversinglight_l", "reversinglight_r", "brakelight_m"}
         Private Shared ReadOnly vehicleBoneOffsets As Vector3() = {New Vector3(0, 0.8F, 0.9F), New Vector3(-0.7F, 2.2F, 0.3F), New Vector3(0.7F, 2.2F, 0.3F), New Vector3(-0.7F, -2.2F, 0.4F), New Vector3(0.7F, -2.2F, 0.4F), New Vector3(-0.6F, -2.25F, 0.4F), New Vector3(0.6F, -2.25F, 0.4F), New Vector3(-0.4F, -2.25F, 0.3F), New Vector3(0.4F, -2.25F, 0.3F), New Vector3(0, -2.1F, 0.9F)}
 
@@ -607,7 +608,7 @@ Namespace GTA
                 Case Hash.CLEAR_PLAYER_HAS_DAMAGED_AT_LEAST_ONE_PED : playerDamagedPed = False
                 Case Hash.HAS_ENTITY_BEEN_DAMAGED_BY_ENTITY : Return ent IsNot Nothing AndAlso ent.lastDamager IsNot Nothing AndAlso ent.lastDamager Is arg(1)
                 Case Hash.CLEAR_ENTITY_LAST_DAMAGE_ENTITY : If ent IsNot Nothing Then ent.lastDamager = Nothing
-                Case Hash.HAS_ENTITY_CLEAR_LOS_TO_ENTITY_IN_FRONT
+                Case Hash.HAS_ENTITY_CLEAR_LOS_TO_ENTITY_IN_FRONT, CType(ClearLosInFrontNative, Hash)
                     Dim other As Entity = TryCast(arg(1), Entity)
                     If ent Is Nothing OrElse other Is Nothing OrElse ent.Position.DistanceTo(other.Position) > 100 Then Return False
                     If Vector3.Dot(ent.Forward, other.Position - ent.Position) <= 0 Then Return False

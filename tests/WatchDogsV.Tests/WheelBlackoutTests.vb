@@ -197,6 +197,22 @@ Public Class WheelBlackoutTests
     End Sub
 
     <Fact>
+    Public Sub PoliceKeepAPlayerSeenByACopFacingHimDuringTheBlackout()
+        StartScript()
+        StandIn.Clock = New TimeSpan(22, 0, 0)
+        Dim cop As Ped = DirectCast(Spawn("ped", "s_m_y_cop_01", 0, 3, 180), Ped)
+        Ticks(5)
+        UseHackerRow(5)
+        Thread.Sleep(150)
+        Ticks(30)
+        Thread.Sleep(3200)
+        Ticks(101)
+        Assert.True(StandIn.Events.Contains("blackout on"))
+        Assert.Equal(False, PoliceIgnore())
+        Assert.NotEqual("WanderAround", cop.TaskName)
+    End Sub
+
+    <Fact>
     Public Sub BlackoutNeedsTheNightAndAFullBattery()
         StartScript()
         StandIn.Clock = New TimeSpan(4, 0, 0)
