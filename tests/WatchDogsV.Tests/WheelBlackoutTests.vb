@@ -181,12 +181,8 @@ Public Class WheelBlackoutTests
         Assert.Equal(False, PoliceIgnore())
     End Sub
 
-    <Fact>
-    Public Sub PoliceKeepAPlayerSeenByACarDuringTheBlackout()
-        StartScript()
-        StandIn.Clock = New TimeSpan(1, 0, 0)
-        Car("adder", 0, -5)
-        Dim cop As Ped = DirectCast(Spawn("ped", "s_m_y_cop_01", -5, 5), Ped)
+    ''' <summary>Starts the blackout at night and checks that the police still see the player.</summary>
+    Private Sub AssertPoliceKeepSeeingThroughTheBlackout(cop As Ped)
         Ticks(5)
         UseHackerRow(5)
         Thread.Sleep(150)
@@ -197,19 +193,18 @@ Public Class WheelBlackoutTests
     End Sub
 
     <Fact>
+    Public Sub PoliceKeepAPlayerSeenByACarDuringTheBlackout()
+        StartScript()
+        StandIn.Clock = New TimeSpan(1, 0, 0)
+        Car("adder", 0, -5)
+        AssertPoliceKeepSeeingThroughTheBlackout(DirectCast(Spawn("ped", "s_m_y_cop_01", -5, 5), Ped))
+    End Sub
+
+    <Fact>
     Public Sub PoliceKeepAPlayerSeenByACopFacingHimDuringTheBlackout()
         StartScript()
         StandIn.Clock = New TimeSpan(22, 0, 0)
-        Dim cop As Ped = DirectCast(Spawn("ped", "s_m_y_cop_01", 0, 3, 180), Ped)
-        Ticks(5)
-        UseHackerRow(5)
-        Thread.Sleep(150)
-        Ticks(30)
-        Thread.Sleep(3200)
-        Ticks(101)
-        Assert.True(StandIn.Events.Contains("blackout on"))
-        Assert.Equal(False, PoliceIgnore())
-        Assert.NotEqual("WanderAround", cop.TaskName)
+        AssertPoliceKeepSeeingThroughTheBlackout(DirectCast(Spawn("ped", "s_m_y_cop_01", 0, 3, 180), Ped))
     End Sub
 
     <Fact>
