@@ -5,7 +5,7 @@ Imports System.Reflection
 
 ''' <summary>Drives the script through the host stand-in, as the host program does.</summary>
 Public Module Play
-    Public Const Aim As Integer = 25, Attack As Integer = 24, SelectWeapon As Integer = 37
+    Public Const Aim As Integer = 25, SelectWeapon As Integer = 37
     Public Const WheelNext As Integer = 14, WheelPrev As Integer = 15, CellphoneUp As Integer = 172
     Public Const VehAttack As Integer = 69, Arrest As Integer = 49, FrontendCancel As Integer = 202
 

@@ -4,15 +4,6 @@ Imports System.Threading
 Public Class WheelBlackoutTests
     Private Const Pistol As UInteger = 453432689UI, CombatPistol As UInteger = 1593441988UI
 
-    ''' <summary>Holds Tab for two ticks, then moves the mouse by (dx, dy) for one.</summary>
-    Private Sub OpenWheel(dx As Single, dy As Single)
-        StandIn.ControlsDown.Add(SelectWeapon)
-        Ticks(2)
-        StandIn.MouseX = dx
-        StandIn.MouseY = dy
-        Ticks(1)
-    End Sub
-
     Private Sub Release()
         StandIn.ControlsDown.Remove(SelectWeapon)
         Ticks(1)
