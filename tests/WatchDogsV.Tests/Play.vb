@@ -69,10 +69,7 @@ Public Module Play
 
     ''' <summary>Presses a control for one tick and lets it go for one.</summary>
     Public Sub Press(control As Integer)
-        StandIn.ControlsDown.Add(control)
-        Ticks(1)
-        StandIn.ControlsDown.Remove(control)
-        Ticks(1)
+        HoldControl(control, 1)
     End Sub
 
     Public Function Spawn(kind As String, model As String, x As Single, y As Single, Optional heading As Single = 0) As Entity
