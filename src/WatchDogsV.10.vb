@@ -79,7 +79,8 @@ Partial Public Class WatchDogsV : Inherits Script
             bAct = True
             bON = Not bON
             objsTemp.Clear()
-            ' objsTemp holds the cones still moving. tick drops each one as it finishes rising.
+            ' objsTemp holds the cones still moving. tick drops each one as it finishes rising,
+            ' together with its step counter, so tics(i) stays the counter of objsTemp(i).
             objsTemp.AddRange(objs)
             tics.Clear()
             For Each e As Entity In objs
@@ -132,7 +133,7 @@ Partial Public Class WatchDogsV : Inherits Script
                         Next v
                         If bON Then
                             Dim pos As Vector3 = e.Position + Vector3.WorldUp * 0.03F
-                            Dim tic As Short = tics(objs.IndexOf(e))
+                            Dim tic As Short = tics(i)
                             Dim v As Boolean = False
                             ' After 30 steps of 0.03 (about 0.9 units), a 0.1 downward map probe
                             ' checks whether the cone has cleared the surface.
@@ -146,10 +147,10 @@ Partial Public Class WatchDogsV : Inherits Script
                             ' Hard cap at 40 steps, so a cone rises at most 40 × 0.03 = 1.2 units.
                             If tic >= 40 OrElse v Then
                                 objsTemp.RemoveAt(i)
-                                tics.RemoveAt(objs.IndexOf(e))
+                                tics.RemoveAt(i)
                                 Continue For
                             Else
-                                tics(objs.IndexOf(e)) += 1
+                                tics(i) += 1
                             End If
                             ' One 0.03 step per tick. Sinking uses the same step with no cap.
                             Native.Function.Call(Native.Hash.SLIDE_OBJECT, e, pos.X, pos.Y, pos.Z, 1.0, 1.0, 1.0, True)

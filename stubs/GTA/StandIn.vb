@@ -706,7 +706,7 @@ Namespace GTA
                 Case Hash.GET_RADIO_STATION_NAME
                     Dim n As Integer = I(arg(0))
                     Return If(n >= 0 AndAlso n < Stations.Length, Stations(n), "")
-                Case CType(StationCountNative, Hash) : Return Stations.Length - 1
+                Case CType(StationCountNative, Hash) : Return Stations.Length
                 Case CType(TrackIdNative, Hash) : Return If(RadioOn, 1001 + RadioStation * 10 + trackSkips, 0)
                 Case CType(SkipTrackNative, Hash) : trackSkips += 1
             End Select
@@ -720,6 +720,7 @@ Namespace GTA
                 sb.AppendFormat(Inv, "{0} at {1} heading {2:0.#}", e, e.Position, e.Heading)
                 If Not e.IsVisible Then sb.Append(" hidden")
                 If e.FreezePosition Then sb.Append(" frozen")
+                If e.missionEntity Then sb.Append(" mission")
                 If e.Velocity.Length() > 0.01 Then sb.AppendFormat(Inv, " velocity {0}", e.Velocity)
                 If TypeOf e Is Ped Then
                     Dim p As Ped = DirectCast(e, Ped)

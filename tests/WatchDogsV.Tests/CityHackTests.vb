@@ -63,6 +63,34 @@ Public Class CityHackTests
     End Sub
 
     <Fact>
+    Public Sub TrafficLightHackRestoresTheLightAndACarThatNeverGotWithin10mOfTheAnchor()
+        StartScript()
+        Dim light As Prop = DirectCast(Spawn("prop", "prop_traffic_01a", 0, 8), Prop)
+        Dim far As Vehicle = Car("adder", 45, -7, "a_m_y_business_01")
+        AimAtIcon(light)
+        Ticks(25)
+        StandIn.KeysDown.Add(Keys.E)
+        For i As Integer = 1 To 120
+            If light.TrafficLightState = 4 Then Exit For
+            Ticks(1)
+        Next
+        StandIn.KeysDown.Remove(Keys.E)
+        ' The first scan sends the car towards the anchor (-15, -7) at high power; the window
+        ' ends before it gets there.
+        For i As Integer = 1 To 210
+            If far.EnginePowerMultiplier = 100.0F Then Exit For
+            Ticks(1)
+        Next
+        Assert.Equal(100.0F, far.EnginePowerMultiplier)
+        Threading.Thread.Sleep(10000)
+        Ticks(2)
+        Assert.True(Flat(far.Position, -15, -7) > 10)
+        Assert.Equal(6, light.TrafficLightState)
+        Assert.Equal(1.0F, far.EnginePowerMultiplier)
+        Assert.Equal(1.0F, far.EngineTorqueMultiplier)
+    End Sub
+
+    <Fact>
     Public Sub AtmHackGathersPedsWhoFightAtTheDropPointLeavesCopsWhileWantedAndReleasesThemAfter20s()
         StartScript()
         Game.Player.WantedLevel = 3
@@ -154,5 +182,27 @@ Public Class CityHackTests
         HoldKey(Keys.E, 150)
         Ticks(80)
         Assert.All(cones, Sub(c) Assert.True(c.Position.Z <= -1.5F AndAlso Not c.IsVisible))
+    End Sub
+
+    <Fact>
+    Public Sub RoadBlockConeStoppedByTheGroundProbeLeavesTheOthersRising()
+        StartScript()
+        StandIn.RoadNodes.Add(New KeyValuePair(Of Vector3, Single)(New Vector3(0, 20, 0), 0))
+        StandIn.AimAt(New Vector3(0, 20, 1))
+        Ticks(60)
+        StandIn.KeysDown.Add(Keys.E)
+        Dim cones As Prop() = {}
+        For i As Integer = 1 To 150
+            Ticks(1)
+            cones = StandIn.Entities.OfType(Of Prop)().Where(Function(p) p.Model.ToString() = "prop_roadcone02a").ToArray()
+            If cones.Length > 0 Then Exit For
+        Next
+        StandIn.KeysDown.Remove(Keys.E)
+        ' As if the ground under the first cone lay 0.5 m lower: the probe stops it at the surface
+        ' a few steps before the others reach their 40.
+        cones(0).Position += New Vector3(0, 0, 0.5F)
+        Ticks(60)
+        Assert.InRange(cones(0).Position.Z, -0.05F, 0.1F)
+        Assert.All(cones.Skip(1), Sub(c) Assert.InRange(c.Position.Z, -0.31F, -0.29F))
     End Sub
 End Class

@@ -89,6 +89,8 @@ Public Class TrainTests
         Dim car As Vehicle = DirectCast(Spawn("vehicle", "freightcar", 0, -8), Vehicle)
         engine.Livery = 2 : engine.PrimaryColor = CType(27, VehicleColor) : engine.CustomSecondaryColor = Color.Red
         car.Livery = 3 : car.SecondaryColor = CType(12, VehicleColor) : car.CustomPrimaryColor = Color.Blue
+        Dim rider As Ped = DirectCast(Spawn("ped", "a_m_y_business_01", 0, -8), Ped)
+        StandIn.Seat(rider, car, 0)
         Dim driver As Ped = DerailTrain(engine, car)
         ' Running straight at speed is not enough.
         Ticks(40)
@@ -105,10 +107,12 @@ Public Class TrainTests
         Assert.Equal(Color.Red, cars(0).CustomSecondaryColor)
         Assert.Equal(CType(12, VehicleColor), cars(1).SecondaryColor)
         Assert.Equal(Color.Blue, cars(1).CustomPrimaryColor)
-        ' Free vehicles moving on with one velocity; the driver is put back and killed.
+        ' Free vehicles moving on with one velocity; each occupant is put back into its own car and
+        ' killed.
         Assert.True(cars.All(Function(v) Not v.CruiseSpeed.HasValue AndAlso v.Velocity = cars(0).Velocity AndAlso v.Speed > 60))
-        Assert.Contains(driver.CurrentVehicle, cars)
-        Assert.True(driver.IsDead AndAlso driver.IsVisible)
+        Assert.Same(cars(0), driver.CurrentVehicle)
+        Assert.Same(cars(1), rider.CurrentVehicle)
+        Assert.True(driver.IsDead AndAlso driver.IsVisible AndAlso rider.IsDead)
     End Sub
 
     <Fact>
