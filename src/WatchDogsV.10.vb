@@ -241,7 +241,7 @@ Partial Public Class WatchDogsV : Inherits Script
         Sub New(ByVal pType As hackType, ByVal ent As Entity)
             bAdded = True
 
-            For Each h In et
+            For Each h In hackables
                 Try
                     If THelper.Exists(entTrigger) AndAlso entTrigger.Handle = ent.Handle Then
                         bAdded = False
@@ -261,7 +261,7 @@ Partial Public Class WatchDogsV : Inherits Script
             Next
 
             If bAdded Then
-                et.Add(Me)
+                hackables.Add(Me)
 
                 Me.originalType = pType
                 Me.effectType = pType
@@ -274,10 +274,10 @@ Partial Public Class WatchDogsV : Inherits Script
         ''' </summary>
         Sub New(ByVal pType As hackType, pos As Vector3, rot As Vector3)
 
-            For Each h In et
+            For Each h In hackables
                 If h.fakeEntPos = pos Then Exit Sub
             Next
-            et.Add(Me)
+            hackables.Add(Me)
 
             Me.originalType = pType
             Me.effectType = pType
