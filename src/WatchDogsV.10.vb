@@ -372,27 +372,27 @@ Partial Public Class WatchDogsV : Inherits Script
         Dim didOnStartBar As Boolean = False
         Dim progressValue As Integer = 0
         Dim progressTarget As Integer = 0
-        Dim bPtfxDelay As Boolean = False
-        Dim ptfxDelay As DateTime
+        Dim boltsOn As Boolean = False
+        Dim boltsStart As DateTime
         Dim ptfxHVsON2 As List(Of Integer) = New List(Of Integer)
         Dim ptfxHVsON2ON As Boolean = False
         Dim ptfxHVsU As Double = 0
 
         Public Sub tick()
-            If thermalOn Then
-                ' Effects started in sparkEffects are stopped 4000 ms after thermalTime.
-                thermalOn = (Now.Subtract(thermalTime).TotalMilliseconds < 4000)
-                If Not thermalOn Then
+            If sparksOn Then
+                ' Effects started in sparkEffects are stopped 4000 ms after sparksStart.
+                sparksOn = (Now.Subtract(sparksStart).TotalMilliseconds < 4000)
+                If Not sparksOn Then
                     For Each h In sparkEffects
                         THelper.ptfx_stop(h)
                     Next h
                 End If
             End If
-            If bPtfxDelay Then
-                Dim timeON = Now.Subtract(ptfxDelay).TotalMilliseconds
+            If boltsOn Then
+                Dim timeON = Now.Subtract(boltsStart).TotalMilliseconds
                 ' The hack line is drawn for 1300 ms: jagged bolts for the first 500, then a
                 ' straight line.
-                bPtfxDelay = (timeON < 1300)
+                boltsOn = (timeON < 1300)
                 Dim camRaycastStart As Vector3 = Game.Player.Character.GetBoneCoord(Bone.SKEL_R_Hand, Vector3.RelativeLeft * -0.18F)
                 ' A new random alpha each tick makes the line flicker.
                 Dim r As Integer = 255 * rnd.NextDouble
@@ -452,7 +452,7 @@ Partial Public Class WatchDogsV : Inherits Script
             End If
             ' The background is drawn only when idle() allows it.
             If Not idle() Then Exit Sub
-            drawBackG()
+            drawMarker()
         End Sub
     End Class
 
