@@ -393,55 +393,55 @@ Partial Public Class WatchDogsV : Inherits Script
                 ' The hack line is drawn for 1300 ms: jagged bolts for the first 500, then a
                 ' straight line.
                 boltsOn = (timeON < 1300)
-                Dim camRaycastStart As Vector3 = Game.Player.Character.GetBoneCoord(Bone.SKEL_R_Hand, Vector3.RelativeLeft * -0.18F)
+                Dim handPos As Vector3 = Game.Player.Character.GetBoneCoord(Bone.SKEL_R_Hand, Vector3.RelativeLeft * -0.18F)
                 ' A new random alpha each tick makes the line flicker.
-                Dim r As Integer = 255 * rnd.NextDouble
-                Dim [to] As Vector3
+                Dim alpha As Integer = 255 * rnd.NextDouble
+                Dim target As Vector3
                 If THelper.Exists(entTrigger) Then
                     If effectType = hackType.sparks OrElse originalType = hackType.car OrElse effectType = hackType.camera Then
                         If THelper.isPed(entTrigger) Then
-                            [to] = entTrigger.GetOffsetInWorldCoords(Vector3.Zero)
+                            target = entTrigger.GetOffsetInWorldCoords(Vector3.Zero)
                         Else
-                            [to] = entTrigger.Position
+                            target = entTrigger.Position
                         End If
                     Else
-                        [to] = entTrigger.Position
+                        target = entTrigger.Position
                     End If
                 Else
                     ' Without a live trigger entity, the line aims at the fixed position.
-                    [to] = fakeEntPos
+                    target = fakeEntPos
                 End If
                 ' The endpoint is capped at 100 units along the same direction. A target 250 away
                 ' is drawn to the 100 mark.
-                If [to].DistanceTo(camRaycastStart) > 100.0F Then
-                    [to] = camRaycastStart + Vector3.Normalize([to] - camRaycastStart) * 100.0F
+                If target.DistanceTo(handPos) > 100.0F Then
+                    target = handPos + Vector3.Normalize(target - handPos) * 100.0F
                 End If
                 If timeON > 500 Then
-                    draw3dLine(camRaycastStart, [to], 255, 255, 255, r)
+                    draw3dLine(handPos, target, 255, 255, 255, alpha)
                 Else
                     ' rnd.Next(3, 6) returns 3 to 5, so 4 to 6 bolts are drawn.
-                    For m As Short = 0 To rnd.Next(3, 6)
-                        Dim rng As Vector3 = camRaycastStart
-                        Dim dir As Vector3 = Vector3.Normalize([to] - camRaycastStart)
-                        Dim cam As Vector3 = rng + dir * 1.0F
+                    For bolt As Short = 0 To rnd.Next(3, 6)
+                        Dim boltFrom As Vector3 = handPos
+                        Dim dir As Vector3 = Vector3.Normalize(target - handPos)
+                        Dim boltAim As Vector3 = boltFrom + dir * 1.0F
                         ' Each bolt starts 1 unit toward the target, jittered by 0.1 and up to
                         ' 0.85 vertically.
-                        Dim newV As Vector3 = cam.Around(0.1) + (Vector3.WorldUp * rnd.NextDouble * rnd.Next(-1, 2) * 0.85)
-                        Dim off As Double = System.Math.Max(0.2, System.Math.Min(0.8, rnd.NextDouble)) * 3
+                        Dim boltTo As Vector3 = boltAim.Around(0.1) + (Vector3.WorldUp * rnd.NextDouble * rnd.Next(-1, 2) * 0.85)
+                        Dim stepLength As Double = System.Math.Max(0.2, System.Math.Min(0.8, rnd.NextDouble)) * 3
                         ' Segments stop once within max(0.3, off) of the target or once past it,
                         ' so the loop cannot overshoot.
-                        While newV.DistanceTo([to]) > System.Math.Max(0.3, off) AndAlso newV.DistanceTo([to] + dir) > newV.DistanceTo([to])
-                            draw3dLine(rng, newV, 255, 255, 255, r)
+                        While boltTo.DistanceTo(target) > System.Math.Max(0.3, stepLength) AndAlso boltTo.DistanceTo(target + dir) > boltTo.DistanceTo(target)
+                            draw3dLine(boltFrom, boltTo, 255, 255, 255, alpha)
                             ' Later segments step 1 to 4 units (0.2–0.8 × 5).
-                            off = System.Math.Max(0.2, System.Math.Min(0.8, rnd.NextDouble)) * 5
-                            rng = newV
-                            cam = rng + dir * off
-                            newV = cam.Around(0.3)
+                            stepLength = System.Math.Max(0.2, System.Math.Min(0.8, rnd.NextDouble)) * 5
+                            boltFrom = boltTo
+                            boltAim = boltFrom + dir * stepLength
+                            boltTo = boltAim.Around(0.3)
                         End While
                         ' The final segment always ends exactly on the target.
-                        newV = [to]
-                        draw3dLine(rng, newV, 255, 255, 255, r)
-                    Next m
+                        boltTo = target
+                        draw3dLine(boltFrom, boltTo, 255, 255, 255, alpha)
+                    Next bolt
                 End If
             End If
             ' While another hack is current, lastChecked keeps resetting so this one's timing
