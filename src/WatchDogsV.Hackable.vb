@@ -133,18 +133,18 @@ Partial Public Class WatchDogsV : Inherits Script
                         If bON Then
                             Dim pos As Vector3 = e.Position + Vector3.WorldUp * 0.03F
                             Dim tic As Short = tics(i)
-                            Dim v As Boolean = False
+                            Dim clearedSurface As Boolean = False
                             ' After 30 steps of 0.03 (about 0.9 units), a 0.1 downward map probe
                             ' checks whether the cone has cleared the surface.
                             If tic > 30 Then
-                                Dim r As RaycastResult
-                                r = World.Raycast(pos, pos + Vector3.WorldDown * 0.1F, IntersectOptions.Map, e)
-                                If (r.DitHitAnything AndAlso r.HitCoords.Z < pos.Z) Then
-                                    v = True
+                                Dim probe As RaycastResult
+                                probe = World.Raycast(pos, pos + Vector3.WorldDown * 0.1F, IntersectOptions.Map, e)
+                                If (probe.DitHitAnything AndAlso probe.HitCoords.Z < pos.Z) Then
+                                    clearedSurface = True
                                 End If
                             End If
                             ' Hard cap at 40 steps, so a cone rises at most 40 × 0.03 = 1.2 units.
-                            If tic >= 40 OrElse v Then
+                            If tic >= 40 OrElse clearedSurface Then
                                 objsTemp.RemoveAt(i)
                                 tics.RemoveAt(i)
                                 Continue For
@@ -374,9 +374,6 @@ Partial Public Class WatchDogsV : Inherits Script
         Dim progressTarget As Integer = 0
         Dim boltsOn As Boolean = False
         Dim boltsStart As DateTime
-        Dim ptfxHVsON2 As List(Of Integer) = New List(Of Integer)
-        Dim ptfxHVsON2ON As Boolean = False
-        Dim ptfxHVsU As Double = 0
 
         Public Sub tick()
             If sparksOn Then
