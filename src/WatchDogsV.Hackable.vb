@@ -3,7 +3,6 @@ Imports System.Math
 Imports GTA
 Imports GTA.Native
 Imports GTA.Math
-Imports Bass.Net
 Imports System.Security.Cryptography
 
 Imports System.Windows.Forms
